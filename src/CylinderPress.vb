@@ -1,0 +1,6 @@
+Imports Garretor.QuintinVision
+
+Namespace PLCAP
+
+  
+End Namespace

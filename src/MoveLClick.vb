@@ -1,0 +1,5 @@
+Imports Garretor.QuintinVision
+
+Namespace PLCAP
+
+End Namespace

@@ -1,0 +1,3 @@
+Namespace PLCAP
+
+End Namespace

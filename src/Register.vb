@@ -1,0 +1,5 @@
+Imports KT_Viewer.config
+
+
+Namespace PLCAP
+End Namespace
