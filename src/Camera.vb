@@ -216,8 +216,8 @@ Public Class Camera
     End Function
 
     Public Function CloseHighTrigger(Index As Integer) As Boolean
-        cloneobject.visionOperates(Index).MoudelResults.Clear()
         cloneobject.visionOperates(Index).RunStop()
+        cloneobject.visionOperates(Index).MoudelResults.Clear()
         ' Returns True whatever RunStop does.
         Return True
     End Function
