@@ -100,63 +100,69 @@ Public Class Camera
             ' fails, CCD_Result stays empty for this index.
             cloneobject.visionOperates(Index).MoudelResults.Clear()
             MyMan(Index) = value
-            Dim Frm As Form
-            Frm = Application.OpenForms(0)
-            ' This runs later on the UI thread of the first open form, so the setter returns
-            ' before the operator picks a point. ShowDialog then blocks only that thread.
-            Frm?.BeginInvoke(Sub()
-                                 Try
-                                     If Form(Index) Is Nothing Then
-                                         ' One dialog per index is created on first use and reused
-                                         ' in later sessions.
-                                         Form(Index) = New CCDForm
-                                     End If
-                                     If DisplayStr = "" Then
-                                         Select Case SysLanguage
-                                             Case Language.LanguageEnum.英文
-                                                 Form(Index).Str = cloneobject.visionOperates(Index).Operatename & "ManualMode"
-                                             Case Else
-                                                 Form(Index).Str = cloneobject.visionOperates(Index).Operatename & "手动模式"
-                                         End Select
-                                     Else
-                                         Form(Index).Str = cloneobject.visionOperates(Index).Operatename & "手动_" & DisplayStr & "模式"
-                                     End If
-                                     Dim im As Bitmap = Nothing
-                                     cloneobject.visionOperates(Index).CaptureImage(im)
-                                     If Form(Index).SetImage(im) Then
-                                         Form(Index).org_x = OrgX(Index)
-                                         Form(Index).org_y = OrgY(Index)
-                                         Form(Index).AxisX = AxisX
-                                         Form(Index).AxisY = AxisY
-                                         Form(Index).AxisX_Negate = AxisX_Negate
-                                         Form(Index).AxisY_Negate = AxisY_Negate
-                                         If Form(Index).ShowDialog() = DialogResult.OK Then
-                                             Dim r As New CommonResult With {
-                                                 .ModelNum = -1,
-                                                 .Tooltype = ToolType.Positioning,
-                                                 .Q_COL = Form(Index).Pos.X * Ratio(Index),
-                                                 .Q_ROW = Form(Index).Pos.Y * Ratio(Index),
-                                                 .Q_Angle = Form(Index).Pos.C,
-                                                 .Radius = 0,
-                                                 .Diameter = 0,
-                                                 .Circular = 0,
-                                                 .Q_Pscale = 1,
-                                                 .Q_Socre = 100,
-                                                 .str = ""
-                                             }
-                                             ' Clearing again means the manual point is the only
-                                             ' result, even if a capture completed while the
-                                             ' dialog was open.
-                                             cloneobject.visionOperates(Index).MoudelResults.Clear()
-                                             cloneobject.visionOperates(Index).MoudelResults.Add(r)
+            Try
+                Dim Frm As Form
+                Frm = Application.OpenForms(0)
+                ' This runs later on the UI thread of the first open form, so the setter returns
+                ' before the operator picks a point. ShowDialog then blocks only that thread.
+                Frm?.BeginInvoke(Sub()
+                                     Try
+                                         If Form(Index) Is Nothing Then
+                                             ' One dialog per index is created on first use and reused
+                                             ' in later sessions.
+                                             Form(Index) = New CCDForm
                                          End If
-                                     End If
-                                 Catch ex As Exception
-                                     MsgBox(ex.ToString)
-                                 Finally
-                                     MyMan(Index) = False
-                                 End Try
-                             End Sub)
+                                         If DisplayStr = "" Then
+                                             Select Case SysLanguage
+                                                 Case Language.LanguageEnum.英文
+                                                     Form(Index).Str = cloneobject.visionOperates(Index).Operatename & "ManualMode"
+                                                 Case Else
+                                                     Form(Index).Str = cloneobject.visionOperates(Index).Operatename & "手动模式"
+                                             End Select
+                                         Else
+                                             Form(Index).Str = cloneobject.visionOperates(Index).Operatename & "手动_" & DisplayStr & "模式"
+                                         End If
+                                         Dim im As Bitmap = Nothing
+                                         cloneobject.visionOperates(Index).CaptureImage(im)
+                                         If Form(Index).SetImage(im) Then
+                                             Form(Index).org_x = OrgX(Index)
+                                             Form(Index).org_y = OrgY(Index)
+                                             Form(Index).AxisX = AxisX
+                                             Form(Index).AxisY = AxisY
+                                             Form(Index).AxisX_Negate = AxisX_Negate
+                                             Form(Index).AxisY_Negate = AxisY_Negate
+                                             If Form(Index).ShowDialog() = DialogResult.OK Then
+                                                 Dim r As New CommonResult With {
+                                                     .ModelNum = -1,
+                                                     .Tooltype = ToolType.Positioning,
+                                                     .Q_COL = Form(Index).Pos.X * Ratio(Index),
+                                                     .Q_ROW = Form(Index).Pos.Y * Ratio(Index),
+                                                     .Q_Angle = Form(Index).Pos.C,
+                                                     .Radius = 0,
+                                                     .Diameter = 0,
+                                                     .Circular = 0,
+                                                     .Q_Pscale = 1,
+                                                     .Q_Socre = 100,
+                                                     .str = ""
+                                                 }
+                                                 ' Clearing again means the manual point is the only
+                                                 ' result, even if a capture completed while the
+                                                 ' dialog was open.
+                                                 cloneobject.visionOperates(Index).MoudelResults.Clear()
+                                                 cloneobject.visionOperates(Index).MoudelResults.Add(r)
+                                             End If
+                                         End If
+                                     Catch ex As Exception
+                                         MsgBox(ex.ToString)
+                                     Finally
+                                         MyMan(Index) = False
+                                     End Try
+                                 End Sub)
+            Catch
+                ' No open form, or no handle yet: the dialog will not open, so the index is free again.
+                MyMan(Index) = False
+                Throw
+            End Try
         End Set
     End Property
 
