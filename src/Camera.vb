@@ -101,8 +101,7 @@ Public Class Camera
             cloneobject.visionOperates(Index).MoudelResults.Clear()
             MyMan(Index) = value
             Try
-                Dim Frm As Form
-                Frm = Application.OpenForms(0)
+                Dim Frm As Form = Application.OpenForms(0)
                 ' This runs later on the UI thread of the first open form, so the setter returns
                 ' before the operator picks a point. ShowDialog then blocks only that thread.
                 Frm?.BeginInvoke(Sub()
